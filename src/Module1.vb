@@ -8,6 +8,7 @@ Module Module1
         On Error GoTo SkipPng
         ' Any rendering error jumps to SkipPng, so the page count is still written.
         If Command() = Nothing Then
+            Exit Sub
         Else
             ' The first character gives how many digits the page number has; "3125C:\a.pdf" means
             ' page 125 of C:\a.pdf.

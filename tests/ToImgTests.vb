@@ -25,4 +25,11 @@ Public Class ToImgTests
         File.WriteAllText(notPdf, "not a PDF")
         Assert.Equal("", NumPdf(notPdf))
     End Sub
+
+    <Fact>
+    Sub EndsCleanlyWithNoArgument()
+        Dim run = Process.Start("mono", {Path.Combine(Root, "src", "bin", "Debug", "net48", "toIMG.exe")})
+        run.WaitForExit()
+        Assert.Equal(0, run.ExitCode)
+    End Sub
 End Class
