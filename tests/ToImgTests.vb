@@ -3,11 +3,12 @@ Imports Xunit
 
 Public Class ToImgTests
     Private Shared ReadOnly Root As String = Path.Combine(AppContext.BaseDirectory, "..", "..", "..", "..")
+    Private Shared ReadOnly Exe As String = Path.Combine(Root, "src", "bin", "Debug", "net48", "toIMG.exe")
 
     ' Runs toIMG under Mono as its caller does, for page 1 of pdf, and returns what NumPDF.txt holds.
     Private Shared Function NumPdf(pdf As String) As String
         Dim tmp = Directory.CreateTempSubdirectory().FullName
-        Dim start As New ProcessStartInfo("mono", {Path.Combine(Root, "src", "bin", "Debug", "net48", "toIMG.exe"), "11" & pdf})
+        Dim start As New ProcessStartInfo("mono", {Exe, "11" & pdf})
         start.Environment("Tmp") = tmp
         start.Environment("MONO_IOMAP") = "all"
         Process.Start(start).WaitForExit()
@@ -28,7 +29,7 @@ Public Class ToImgTests
 
     <Fact>
     Sub EndsCleanlyWithNoArgument()
-        Dim run = Process.Start("mono", {Path.Combine(Root, "src", "bin", "Debug", "net48", "toIMG.exe")})
+        Dim run = Process.Start("mono", {Exe})
         run.WaitForExit()
         Assert.Equal(0, run.ExitCode)
     End Sub
