@@ -12,9 +12,9 @@ Module Module1
         Else
             ' The first character gives how many digits the page number has; "3125C:\a.pdf" means
             ' page 125 of C:\a.pdf.
-            Dim PageNumber As Byte = Left(Command(), 1)
-            Dim PageNu As Long = Mid(Command(), 2, PageNumber)
-            Dim File As String = Mid(Command(), 2 + PageNumber)
+            Dim PageDigits As Byte = Left(Command(), 1)
+            Dim PageNu As Long = Mid(Command(), 2, PageDigits)
+            Dim File As String = Mid(Command(), 2 + PageDigits)
             Dim TmpPath As String = Environ("Tmp")
             Dim Instance1 As New PdfToPng(File, PageNu, TmpPath + "\tmpPDF.png")
             Dim dataResult As String = Instance1.PDFtoImg.Result
@@ -22,9 +22,9 @@ Module Module1
 SkipPng:
         '02Make Number File
 
-        Dim PageNumber1 As Byte = Left(Command(), 1)
-        Dim PageNu1 As Long = Mid(Command(), 2, PageNumber1)
-        Dim File1 As String = Mid(Command(), 2 + PageNumber1)
+        Dim PageDigits1 As Byte = Left(Command(), 1)
+        Dim PageNu1 As Long = Mid(Command(), 2, PageDigits1)
+        Dim File1 As String = Mid(Command(), 2 + PageDigits1)
         Dim TmpPath1 As String = Environ("Tmp")
         Dim Instance2 As New PdfToPng(File1, PageNu1, TmpPath1 + "\tmpPDF.png")
         Dim dataResult1 As String = Instance2.PageNumbers.Result
